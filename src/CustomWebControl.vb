@@ -88,7 +88,7 @@ Public Class CollapsibleDataGrid
         ' Rows must already be sorted by SortByFieldName. A value that comes back later starts a
         ' second header.
         While i < SortedDs.Tables(0).Rows.Count
-            CurrentValue = SortedDs.Tables(0).Rows(i).Item(Me._SortByFieldName).ToString
+            CurrentValue = SortedDs.Tables(0).Rows(i).Item(Me.SortByFieldName).ToString
             ' Zero groups on the whole value. Values shorter than SortOnLength stay whole. With 1,
             ' "Apple", "Avocado" and "Banana" give headers "A" and "B".
             If Not SortOnLength = Nothing Then
@@ -136,15 +136,15 @@ Public Class CollapsibleDataGrid
             'If i is on a clickable row then modify the cells & controls in the row
             If Not dsBoundDataSource.Tables(0).Rows(i).Item(Me.ClickableFieldName).ToString = "" Then
                 ' Every item must hold a Label with this ID, or the next line throws.
-                Dim ClickableCell As Label = dgCollapsible.Items(i).FindControl(Me._ClickableColumnID)
+                Dim ClickableCell As Label = dgCollapsible.Items(i).FindControl(Me.ClickableColumnID)
                 ClickableCell.Text = CollapsibleText
-                ClickableCell.BackColor = Me._ClickableCellBackColor
+                ClickableCell.BackColor = Me.ClickableCellBackColor
                 ClickableCell.ForeColor = Me.ClickableCellForeColor
 
                 If Not Me.SortByColumnID = "" Then
-                    Dim SortByCell As Label = dgCollapsible.Items(i).FindControl(Me._SortByColumnID)
-                    SortByCell.BackColor = Me._SortByCellBackColor
-                    SortByCell.ForeColor = Me._SortByCellForeColor
+                    Dim SortByCell As Label = dgCollapsible.Items(i).FindControl(Me.SortByColumnID)
+                    SortByCell.BackColor = Me.SortByCellBackColor
+                    SortByCell.ForeColor = Me.SortByCellForeColor
                 End If
 
                 j = 0
@@ -192,7 +192,7 @@ Public Class CollapsibleDataGrid
         While i < dgCollapsible.Items.Count
             'If i is on a clickable row then add the JavaScript 
             'to show & hide the non clickable rows to the clickable row
-            Dim ClickableCell As Label = dgCollapsible.Items(i).FindControl(Me._ClickableColumnID)
+            Dim ClickableCell As Label = dgCollapsible.Items(i).FindControl(Me.ClickableColumnID)
             ' Headers are found by non-empty label text, so detail rows must render this label
             ' empty.
             If Not ClickableCell.Text = "" Then
@@ -200,7 +200,7 @@ Public Class CollapsibleDataGrid
                 j = i + 1
                 While j < dgCollapsible.Items.Count
                     'Once we find a clickable row or pass the end of the row control, write the script tags from i to j-1
-                    Dim newClickable As Label = dgCollapsible.Items(j).FindControl(Me._ClickableColumnID)
+                    Dim newClickable As Label = dgCollapsible.Items(j).FindControl(Me.ClickableColumnID)
                     If newClickable.Text = "" Then
                         TemplateRowIDs = TemplateRowIDs & dgCollapsible.Items(j).ClientID & ","
                         ' The id attribute lets the onclick script find each detail row by
@@ -209,7 +209,7 @@ Public Class CollapsibleDataGrid
                     Else 'Found next clickable row so add stop and add clickable script
                         ' Both texts go inside quoted script strings, so they must not contain an
                         ' apostrophe.
-                        ClickableCell.Attributes.Add("onclick", "Javascript:ShowHideData(this,'" & TemplateRowIDs & "','" & Me._CollapsibleText & "','" & Me._ExpandableText & "');")
+                        ClickableCell.Attributes.Add("onclick", "Javascript:ShowHideData(this,'" & TemplateRowIDs & "','" & Me.CollapsibleText & "','" & Me.ExpandableText & "');")
                         TemplateRowIDs = "" 'Reset for the next found clickable row
                         Exit While
                     End If
@@ -217,7 +217,7 @@ Public Class CollapsibleDataGrid
                     ' This covers the last header's group, which has no header after it. A header
                     ' in the last item gets no onclick.
                     If j = dgCollapsible.Items.Count - 1 Then 'Just incase this is the last clickable row & there aren't any other clickables after this
-                        ClickableCell.Attributes.Add("onclick", "Javascript:ShowHideData(this,'" & TemplateRowIDs & "','" & Me._CollapsibleText & "','" & Me._ExpandableText & "');")
+                        ClickableCell.Attributes.Add("onclick", "Javascript:ShowHideData(this,'" & TemplateRowIDs & "','" & Me.CollapsibleText & "','" & Me.ExpandableText & "');")
                         TemplateRowIDs = ""
                     End If
 
