@@ -152,17 +152,13 @@ Public Class CollapsibleDataGrid
                 For j = 0 To dgCollapsible.Items(i).Cells.Count - 1
                     For Each ctl As Control In dgCollapsible.Items(i).Cells(j).Controls
                         If TypeOf ctl Is WebControls.Button Then
-                            Dim btnToHide As WebControls.Button = ctl
-                            btnToHide.Visible = False
+                            ctl.Visible = False
                         ElseIf TypeOf ctl Is WebControls.LinkButton Then
-                            Dim btnToHide As WebControls.LinkButton = ctl
-                            btnToHide.Visible = False
+                            ctl.Visible = False
                         ElseIf TypeOf ctl Is WebControls.HyperLink Then
-                            Dim btnToHide As WebControls.HyperLink = ctl
-                            btnToHide.Visible = False
+                            ctl.Visible = False
                         ElseIf TypeOf ctl Is HtmlControls.HtmlControl Then
-                            Dim btnToHide As HtmlControls.HtmlControl = ctl
-                            btnToHide.Visible = False
+                            ctl.Visible = False
                         End If
                     Next
                 Next
@@ -205,7 +201,7 @@ Public Class CollapsibleDataGrid
                         TemplateRowIDs = TemplateRowIDs & dgCollapsible.Items(j).ClientID & ","
                         ' The id attribute lets the onclick script find each detail row by
                         ' ClientID.
-                        CType(dgCollapsible.Items(j), WebControls.TableRow).Attributes.Add("id", dgCollapsible.Items(j).ClientID)
+                        dgCollapsible.Items(j).Attributes.Add("id", dgCollapsible.Items(j).ClientID)
                     Else 'Found next clickable row so add stop and add clickable script
                         ' Both texts go inside quoted script strings, so they must not contain an
                         ' apostrophe.
